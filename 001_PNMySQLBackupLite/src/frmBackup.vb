@@ -298,8 +298,6 @@ Public Class frmBackup
 
         Try
 
-            Dim DS As New DataSet
-
             If Me.DB_List_ToExport.Count < 1 Then
                 Exit Sub
             End If
@@ -314,6 +312,7 @@ Public Class frmBackup
 
                 Dim tmpRet As String
 
+                Dim DS As New DataSet
                 DS.ReadXml(Me.getTempDirectory() & "\hwExternDBs.xml")
 
                 Dim DRT() As DataRow = DS.Tables("hwExternDBs").Select("DBName = '" & Me.DB_List_ToExport(i) & "'")
