@@ -507,7 +507,7 @@ Public Class frmBackup
             ' Max-1 listed folders are kept. The new "0" brings the total back to Max.
             If dinfo.GetDirectories.Count >= MaxNumberOfSubFolders Then
 
-                For Each SubDinfo As DirectoryInfo In dinfo.GetDirectories
+                For Each SubDinfo As DirectoryInfo In dinfo.GetDirectories.OrderBy(Function(d) d.Name)
 
                     Count = Count + 1
 
