@@ -908,8 +908,6 @@ Public Class frmBackup
 
                             Me.StatusText = "Importiere " & fName & " in die " & Me.ImportDB & " - Datenbank"
 
-                            Using ImportCMD
-
                                 Using MySqlB As New MySqlBackup(ImportCMD)
 
                                     ImportCMD.Connection = conn
@@ -940,8 +938,6 @@ Public Class frmBackup
                                     conn.Close()
 
                                 End Using
-
-                            End Using
 
                         End If
 
