@@ -72,17 +72,10 @@ Public Class LiteTests
         Assert.Equal({"3"}, Query("SELECT Nr FROM hw_import.Zwei"))
         Assert.Equal(Before, Query("SELECT @@global.max_allowed_packet"))
         Assert.Equal("", ErrorLog(Root))
-    End Sub
 
-    <Fact>
-    Public Sub L3_ImportOfABrokenDumpIsReportedAndLogged()
-        Sql("DROP DATABASE IF EXISTS hw_import", "CREATE DATABASE hw_import")
-        Dim Root As String = Lay()
-        Dim Broken As String = Path.Combine(Root, "kaputt.sql")
-        File.WriteAllText(Broken, "INSERT INTO Fehlt VALUES (1);" & vbLf)
-
-        ' The error, then the final message.
-        Assert.Equal(2, RunLite(Root, "Import|" & Broken & ";|hw_import||||||64"))
+        ' A broken dump: the error, then the final message.
+        File.WriteAllText(First, "INSERT INTO Fehlt VALUES (1);" & vbLf)
+        Assert.Equal(2, RunLite(Root, "Import|" & First & ";|hw_import||||||64"))
         Assert.Contains("hw_import.Fehlt' doesn't exist", ErrorLog(Root))
     End Sub
 
