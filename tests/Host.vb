@@ -53,16 +53,18 @@ Public Module Host
         Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """")
         P.StandardOutput.ReadToEndAsync()
         Dim Answered As Integer = 0
+        Dim Clicked As String = ""
+        Dim ClickedAt As Date
         Dim Deadline As Date = Now.AddMinutes(2)
         Do Until P.WaitForExit(300)
             If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
             Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
-            If Ok <> "" Then
+            ' A message is counted once; a click that came before the box took input is repeated.
+            If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
+                If Ok <> Clicked Then Answered += 1
                 Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
-                Answered += 1
-                Do While Xdotool("search --onlyvisible --name ^OK$") = Ok AndAlso Not P.HasExited AndAlso Now < Deadline
-                    Threading.Thread.Sleep(100)
-                Loop
+                Clicked = Ok
+                ClickedAt = Now
             End If
         Loop
         Return Answered
