@@ -30,8 +30,8 @@ Public Module Host
         Return Root
     End Function
 
-    Public Function Mono(ByVal Program As String, ByVal Argument As String, Optional ByVal Test As String = "") As Process
-        Dim Start As New ProcessStartInfo("mono", "--debug """ & Program & """ " & Argument) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    Public Function Mono(ByVal Program As String, ByVal Argument As String, Optional ByVal Test As String = "", Optional ByVal Options As String = "--debug") As Process
+        Dim Start As New ProcessStartInfo("mono", Options & " """ & Program & """ " & Argument) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Start.EnvironmentVariables("MONO_IOMAP") = "all"
         Start.EnvironmentVariables("LANG") = "de_DE.UTF-8"
         Start.EnvironmentVariables("FORM_TEST") = Test
@@ -47,27 +47,27 @@ Public Module Host
 
     ''' <summary>
     ''' Runs the Lite program with its one argument, as the host program does, and answers each
-    ''' of its messages by clicking OK until it ends. Returns the number of messages answered.
+    ''' of its messages by clicking OK until it ends. Returns the texts of the messages.
     ''' </summary>
-    Public Function RunLite(ByVal Root As String, ByVal Argument As String) As Integer
-        Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """")
-        P.StandardOutput.ReadToEndAsync()
-        Dim Answered As Integer = 0
+    Public Function RunLite(ByVal Root As String, ByVal Argument As String) As List(Of String)
+        ' The trace prints each message's text, as mono reads the arguments of MessageBox.Show.
+        Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """", "", "--debug --trace=M:System.Windows.Forms.MessageBox:Show")
+
+        Dim Output As Task(Of String) = P.StandardOutput.ReadToEndAsync()
         Dim Clicked As String = ""
         Dim ClickedAt As Date
         Dim Deadline As Date = Now.AddMinutes(2)
         Do Until P.WaitForExit(300)
             If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
             Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
-            ' A message is counted once; a click that came before the box took input is repeated.
+            ' A message is clicked once; a click that came before the box took input is repeated.
             If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
-                If Ok <> Clicked Then Answered += 1
                 Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
                 Clicked = Ok
                 ClickedAt = Now
             End If
         Loop
-        Return Answered
+        Return Text.RegularExpressions.Regex.Matches(Output.Result, "MessageBox:Show \(.*?\)\(\[STRING:0x[0-9a-f]+:(.*?)\](, |\))", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).Select(Function(M) M.Groups(1).Value).ToList()
     End Function
 
     Public Function ErrorLog(ByVal Root As String) As String

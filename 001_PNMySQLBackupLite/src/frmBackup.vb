@@ -14,10 +14,12 @@ Public Class frmBackup
     Dim listErrorTables As New List(Of String)
 
     ''' <summary>
-    ''' SuccessExport is overwritten for each database, so the final message reports the outcome of
-    ''' the last export attempt.
+    ''' SuccessExport is overwritten for each database; FailedExport is set by any database that
+    ''' could not be read or exported, so the final message reports a failure even when a later
+    ''' database succeeds.
     ''' </summary>
     Dim SuccessExport As Boolean = False
+    Dim FailedExport As Boolean = False
     Dim DB_List_ToExport As New List(Of String)
 
     Dim ExportFolder As String = String.Empty
@@ -228,13 +230,23 @@ Public Class frmBackup
 
     End Function
 
+    ''' <summary>
+    ''' Shows a message on the window's own thread, also when the export or import worker asks:
+    ''' under Mono, a message box on a worker thread can crash the program.
+    ''' </summary>
+    Private Function MsgBox(ByVal Prompt As Object) As MsgBoxResult
+        If Me.InvokeRequired Then Return Me.Invoke(Function() Interaction.MsgBox(Prompt))
+        Return Interaction.MsgBox(Prompt)
+    End Function
+
     Private Function ApplicationPath() As String
         Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location)
     End Function
 
     ''' <summary>
     ''' Appends to Error.txt next to the executable. Above 2 MB (2,097,152 bytes) the file is
-    ''' renamed with the short date appended, and a new file is started. All exceptions are
+    ''' renamed with the short date appended ('/' read as '.'), and the time too when that day's
+    ''' name is taken, and a new file is started. All exceptions are
     ''' swallowed, so this can be called from catch blocks without raising again.
     ''' </summary>
     Public Sub WriteErrorLog(ByVal ErrorMessage As String)
@@ -255,8 +267,8 @@ Public Class frmBackup
 
                     If FI.Length > (1024 * 1024 * 2) Then
 
-                        Dim fileNameNew As String = FileN & "_" & Now.ToShortDateString
-
+                        Dim fileNameNew As String = FileN & "_" & Now.ToShortDateString.Replace("/", ".")
+                        If IO.File.Exists(fileNameNew) Then fileNameNew = fileNameNew & "_" & Format(Now, "HH_mm_ss")
 
                         FI.MoveTo(fileNameNew)
 
@@ -302,6 +314,8 @@ Public Class frmBackup
                 Exit Sub
             End If
 
+            Dim Rotated As Boolean = False
+
             For i As Integer = 0 To Me.DB_List_ToExport.Count - 1
 
                 Me.listTables.Clear()
@@ -319,7 +333,7 @@ Public Class frmBackup
 
                 For Each DR As DataRow In DRT
 
-                    tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & ";"
+                    tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & ";"
 
                     Dim connTmp As New MySqlConnection(tmpRet)
                     Dim tmpDT As New DataTable
@@ -339,6 +353,7 @@ Public Class frmBackup
 
                             Catch ex As Exception
                                 WriteErrorLog(ex.Message & " " & ex.StackTrace)
+                                Me.FailedExport = True
                             End Try
 
                         End Using
@@ -364,7 +379,8 @@ Public Class frmBackup
 
                 Next
 
-                ' A database with no exportable table is skipped, with no file and no message.
+                ' A database with no exportable table is skipped, with no file and no message of
+                ' its own; one whose tables could not be read makes the final message a failure.
                 If Me.listTables.Count < 1 Then
                     Continue For
                 Else
@@ -383,11 +399,12 @@ Public Class frmBackup
                     Me.StatusText = "Exportiere Datenbank: " & Me.DB_List_ToExport(i).Replace(".MDB", "") & " - " & Me.listTables.Count & " Tabellen"
 
                     ' Rotation and the switch of ExportFolder to its "\0" subfolder happen only
-                    ' here, so later databases write into the same folder.
-                    If i = 0 Then
+                    ' for the first database exported, so later databases write into the same folder.
+                    If Rotated = False Then
 
                         CheckSubFolder_AndDelete(Me.ExportFolder, Me.ExportFolderCount)
                         Me.ExportFolder = Me.ExportFolder & "\0"
+                        Rotated = True
 
                         If IO.Directory.Exists(Me.ExportFolder) = False Then
                             IO.Directory.CreateDirectory(Me.ExportFolder)
@@ -396,7 +413,7 @@ Public Class frmBackup
                     End If
 
                     ' Connection Timeout is given in seconds.
-                    tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & "; Connection Timeout=99999 "
+                    tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & "; Connection Timeout=99999 "
                     ' Example: DATEN.MDB exported at 14:05 gives DATEN_yyyy_MM_dd_14_05.sql, with
                     ' the current date filled in.
                     Dim fName As String = Me.ExportFolder & "\" & Me.DB_List_ToExport(i).Replace(".MDB", "") & "_" & Format(Now(), "yyyy_MM_dd") & "_" & Format(Now(), "HH_mm") & ".sql"
@@ -436,12 +453,14 @@ Public Class frmBackup
                                                 Me.WriteErrorLog(myEx.Message & "_" & myEx.StackTrace)
                                                 MsgBox(myEx.Message)
                                                 Me.SuccessExport = False
+                                                Me.FailedExport = True
                                             End Try
 
                                         Else
                                             Me.WriteErrorLog("Backup konnte nicht gestartet werden. UNC-Anmeldung ist fehlgeschlagen")
                                             MsgBox("Backup konnte nicht gestartet werden. UNC-Anmeldung ist fehlgeschlagen")
                                             Me.SuccessExport = False
+                                            Me.FailedExport = True
                                         End If
 
                                     End Using
@@ -455,6 +474,7 @@ Public Class frmBackup
                                         Me.WriteErrorLog(myEx.Message & "_" & myEx.StackTrace)
                                         MsgBox(myEx.Message)
                                         Me.SuccessExport = False
+                                        Me.FailedExport = True
                                     End Try
                                 End If
 
@@ -477,7 +497,7 @@ Public Class frmBackup
             Me.SuccessExport = False
         End Try
 
-        If Me.SuccessExport = True Then
+        If Me.SuccessExport = True AndAlso Me.FailedExport = False Then
             MsgBox("Export der Daten erfolgreich abgeschlossen")
         Else
             MsgBox("Export der Daten war nicht erfolgreich")
@@ -504,10 +524,11 @@ Public Class frmBackup
 
 
             ' Count starts at 1 for the first folder, so once the limit is reached only the first
-            ' Max-1 listed folders are kept. The new "0" brings the total back to Max.
+            ' Max-1 folders in number order, the newest, are kept; folders whose names are not
+            ' numeric come last. The new "0" brings the total back to Max.
             If dinfo.GetDirectories.Count >= MaxNumberOfSubFolders Then
 
-                For Each SubDinfo As DirectoryInfo In dinfo.GetDirectories.OrderBy(Function(d) d.Name)
+                For Each SubDinfo As DirectoryInfo In dinfo.GetDirectories.OrderBy(Function(d) If(IsNumeric(d.Name), Val(d.Name), Double.MaxValue))
 
                     Count = Count + 1
 
@@ -718,7 +739,7 @@ Public Class frmBackup
     ''' </summary>
     Private Function getMySQLVariables(ByVal DBName As String, ByVal VarName As String) As String
 
-        Dim tmpRet As String = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+        Dim tmpRet As String = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
         Dim conn As New MySqlConnection(tmpRet)
         Dim myDT As New DataTable
 
@@ -759,7 +780,7 @@ Public Class frmBackup
     Private Function SetMySQL_Timeout(ByVal DBName As String, ByVal Write_Timeout As Integer, ByVal Read_Timeout As Integer)
 
         Dim tmpRet As String
-        tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+        tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
         Dim conn As New MySqlConnection(tmpRet)
 
         Using conn
@@ -788,7 +809,7 @@ Public Class frmBackup
         Try
 
             Dim tmpRet As String
-            tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+            tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
 
             Dim conn As New MySqlConnection(tmpRet)
 
@@ -822,7 +843,7 @@ Public Class frmBackup
         Try
 
             Dim tmpRet As String
-            tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+            tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
 
             Dim conn As New MySqlConnection(tmpRet)
 
@@ -868,14 +889,17 @@ Public Class frmBackup
     ''' </summary>
     Private Sub Import()
 
-        ' ImpOK is overwritten for each file, so the final message reflects the last file
-        ' processed. If no listed file exists, it stays False.
+        ' ImpOK is overwritten for each file; ImpFailed is set by any file that fails, so the final
+        ' message reports a failure even when a later file succeeds. If no listed file exists,
+        ' ImpOK stays False.
         Dim ImpOK As Boolean = False
+        Dim ImpFailed As Boolean = False
+        ' This value is in bytes. It is converted back to MB when it is restored below.
+        Dim MaxAllowedPacketBefore As Integer = 0
 
         Try
 
-            ' This value is in bytes. It is converted back to MB when it is restored below.
-            Dim MaxAllowedPacketBefore As Integer = Get_MySQL_ShowGlobalVar(Me.ImportDB, "max_allowed_packet")
+            MaxAllowedPacketBefore = Get_MySQL_ShowGlobalVar(Me.ImportDB, "max_allowed_packet")
 
             ' A value of 0 falls back to 100 MB.
             If Me.max_AllowedPacket = 0 Then Me.max_AllowedPacket = 100
@@ -884,7 +908,7 @@ Public Class frmBackup
             ' conn is opened below.
             Set_MySQL_MaxAllowedPacket(Me.ImportDB, Me.max_AllowedPacket)
 
-            Dim tmpRet = "server=" & Me.Server & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.ImportDB & ";"
+            Dim tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.ImportDB & ";"
             Dim successImport As Boolean = False
 
             Dim conn As New MySqlConnection(tmpRet)
@@ -925,6 +949,7 @@ Public Class frmBackup
 
                                     Catch ex As Exception
                                         ImpOK = False
+                                        ImpFailed = True
                                         MsgBox(ex.Message)
                                         Me.WriteErrorLog(ex.Message & "_" & ex.StackTrace)
                                     End Try
@@ -932,6 +957,7 @@ Public Class frmBackup
                                     ' logged and shown.
                                     If MySqlB.ImportInfo.ErrorLogFile <> "" Then
                                         ImpOK = False
+                                        ImpFailed = True
                                         Me.WriteErrorLog(MySqlB.ImportInfo.ErrorLogFile)
                                         MsgBox(MySqlB.ImportInfo.ErrorLogFile)
                                     End If
@@ -947,17 +973,19 @@ Public Class frmBackup
 
             End Using
 
-            ' Integer division turns bytes back into MB for the setter, which multiplies by
-            ' 1024*1024 again. For example, 67108864 \ 1048576 = 64, giving 64 MB. A value that is
-            ' not a whole number of MB is rounded down.
-            Set_MySQL_MaxAllowedPacket(Me.ImportDB, MaxAllowedPacketBefore \ 1048576)
-
         Catch ex As Exception
+            ImpFailed = True
             MsgBox(ex.Message)
             Me.WriteErrorLog(ex.Message & "_" & ex.StackTrace)
+        Finally
+            ' Integer division turns bytes back into MB for the setter, which multiplies by
+            ' 1024*1024 again. For example, 67108864 \ 1048576 = 64, giving 64 MB. A value that is
+            ' not a whole number of MB is rounded down. It is set back after a failure too, unless
+            ' the value could not be read at all.
+            If MaxAllowedPacketBefore > 0 Then Set_MySQL_MaxAllowedPacket(Me.ImportDB, MaxAllowedPacketBefore \ 1048576)
         End Try
 
-        If ImpOK = True Then
+        If ImpOK = True AndAlso ImpFailed = False Then
             MsgBox("Import der Daten ist erfolgreich abgeschlossen")
         Else
             MsgBox("Import der Daten war nicht erfolgreich")
