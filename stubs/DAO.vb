@@ -29,6 +29,10 @@ Namespace DAO
             Return New Recordset(Table.Select(Query.Groups(2).Value))
         End Function
 
+        ''' <summary>The file was read whole when it was opened, so there is nothing to release.</summary>
+        Public Sub Close()
+        End Sub
+
     End Class
 
     Public Class Recordset
@@ -48,6 +52,10 @@ Namespace DAO
 
         Public Sub MoveNext()
             Position += 1
+        End Sub
+
+        ''' <summary>The rows are held in memory, so there is nothing to release.</summary>
+        Public Sub Close()
         End Sub
 
         Public ReadOnly Property EOF As Boolean

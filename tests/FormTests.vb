@@ -40,8 +40,21 @@ Public Class FormTests
         Using W As New Window
             W.ChooseExportDatabase("hw_adressen")
             Assert.Equal({"Adressen", "Alt", "Kontakte"}, Sorted(W.Items("ListView1")))
+            W.Check("ListView1", "Adressen")
             W.ChooseExportDatabase("hw_daten")
             Assert.Equal({"hw_daten"}, W.CheckedItems("ListView2"))
+            Assert.Equal({"Alt2", "Daten"}, Sorted(W.Items("ListView1")))
+            ' The table checked in hw_adressen is none of hw_daten's: none is checked now.
+            W.Ui(Sub() W.Find(Of TextBox)("txtExportFile").Text = Path.Combine(Root, "f2.sql"))
+            W.Click("btnExport")
+            Assert.Equal("Es wurden keine Tabellen ausgewählt. Soll die ganze Datenbank gesichert werden", W.Message("No"))
+
+            ' Another database checked while the tables still load: its tables come next.
+            W.Ui(Sub()
+                     W.Check("ListView2", "hw_adressen")
+                     W.Check("ListView2", "hw_daten")
+                 End Sub)
+            W.WaitFor(Function() Not W.Find(Of ProgressBar)("ProgressBar1").Visible)
             Assert.Equal({"Alt2", "Daten"}, Sorted(W.Items("ListView1")))
         End Using
     End Sub
@@ -110,7 +123,11 @@ Public Class FormTests
                      W.Find(Of TextBox)("txtExportFile").Text = Dump
                      W.Find(Of CheckBox)("cbTrigger").Checked = True
                  End Sub)
-            W.Click("btnExport")
+            ' A second click while the export runs starts nothing.
+            W.Ui(Sub()
+                     W.Find(Of Button)("btnExport").PerformClick()
+                     W.Find(Of Button)("btnExport").PerformClick()
+                 End Sub)
             Assert.Equal("Export erfolgreich abgeschlossen", W.Message())
         End Using
         Dim Text As String = File.ReadAllText(Dump)
@@ -134,11 +151,18 @@ Public Class FormTests
             W.Click("btnImport")
             Assert.Equal("Es wurde keine Import-Datei ausgewählt. Import-Vorgang wird abgebrochen", W.Message())
             W.Ui(Sub() W.Find(Of TextBox)("txtImportFile").Text = Dump)
+            ' A database checked and unchecked again is no target.
+            W.Check("ListView3", "hw_import")
+            W.Check("ListView3", "hw_import", False)
             W.Click("btnImport")
             Assert.Equal("Es wurde keine Datenbank ausgewählt. Import-Vorgang wird abgebrochen", W.Message())
 
             W.Check("ListView3", "hw_import")
-            W.Click("btnImport")
+            ' A second click while the import runs starts nothing.
+            W.Ui(Sub()
+                     W.Find(Of Button)("btnImport").PerformClick()
+                     W.Find(Of Button)("btnImport").PerformClick()
+                 End Sub)
             Assert.Equal("Die Datei '" & Dump & "' wurde erfolgreich in die Datenbank 'hw_import' eingelesen.", W.Message())
             Assert.Equal({"Äpfel"}, Query("SELECT Name FROM hw_import.Eins"))
 
@@ -159,6 +183,7 @@ Public Class FormTests
         Using W As New Window
             Assert.Contains("hw_f7", W.Items("ListView3"))
             Assert.Contains("mysql", W.Items("ListView3"))
+            W.Check("ListView3", "hw_f7")
             W.Ui(Sub()
                      W.Find(Of TextBox)("txtUser").Text = "hwleser"
                      W.Find(Of TextBox)("txtPW").Text = "leser"
@@ -166,6 +191,26 @@ Public Class FormTests
                  End Sub)
             Assert.Equal({"hw_f7", "information_schema"}, Sorted(W.Items("ListView2")))
             Assert.Equal({"hw_f7", "information_schema"}, Sorted(W.Items("ListView3")))
+            ' The import target checked before went with the lists.
+            File.WriteAllText(Path.Combine(Root, "f7.sql"), "SELECT 1;" & vbLf)
+            W.Ui(Sub()
+                     W.Find(Of TabControl)("TabControl1").SelectedIndex = 1
+                     W.Find(Of TextBox)("txtImportFile").Text = Path.Combine(Root, "f7.sql")
+                 End Sub)
+            W.Click("btnImport")
+            Assert.Equal("Es wurde keine Datenbank ausgewählt. Import-Vorgang wird abgebrochen", W.Message())
+
+            ' A port where no server listens: the error, then empty lists. The message is answered
+            ' aside, so that the click's own end, and a fault after the message, reaches the test.
+            Dim Answer As Task(Of String) = Task.Run(Function() W.Message())
+            W.Ui(Sub()
+                     W.Find(Of TabControl)("TabControl1").SelectedIndex = 0
+                     W.Find(Of TextBox)("txtPort").Text = "3307"
+                     W.Find(Of Button)("btnSaveConfig").PerformClick()
+                 End Sub)
+            Assert.Contains("Unable to connect to any of the specified MySQL hosts", Answer.Result)
+            Assert.Empty(W.Items("ListView2"))
+            Assert.Empty(W.Items("ListView3"))
         End Using
         Assert.Equal(Before, File.ReadAllText(Ini))
     End Sub

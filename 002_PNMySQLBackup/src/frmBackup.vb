@@ -83,7 +83,7 @@ Public Class frmBackup
         Dim conn As MySqlConnection
         Dim dt As New DataTable
         ' Database is empty until one is checked in ListView2, giving "database=;".
-        Dim strConn As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
+        Dim strConn As String = "server=" & Server & ";port=" & Port & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
         conn = New MySqlConnection(strConn)
 
         Using conn
@@ -103,7 +103,7 @@ Public Class frmBackup
     Private Function ShowTables() As DataTable
         Dim conn As MySqlConnection
         Dim dt As New DataTable
-        Dim strConn As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
+        Dim strConn As String = "server=" & Server & ";port=" & Port & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
         conn = New MySqlConnection(strConn)
 
         Using conn
@@ -131,7 +131,8 @@ Public Class frmBackup
         For Each col As DataColumn In data.Columns
             lvw.Columns.Add(col.ToString)
         Next
-        lvw.Columns.Item(0).Width = -2 ' automatische Breite
+        ' A failed query gives a table without columns, and then there is no column to size.
+        If lvw.Columns.Count > 0 Then lvw.Columns.Item(0).Width = -2 ' automatische Breite
         For Each dr As DataRow In data.Rows
             ' A database NULL arrives as DBNull, not Nothing, and its ToString gives an empty
             ' string.
@@ -157,7 +158,7 @@ Public Class frmBackup
     Private Sub DoExport()
         Try
 
-            Dim strConn As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
+            Dim strConn As String = "server=" & Server & ";port=" & Port & ";user=" & User & ";pwd=" & PW & ";database=" & Database & ";"
             Dim sFile As String = txtExportFile.Text
             ' Create Sql Connection
             Using conn As New MySqlConnection(strConn)
@@ -204,13 +205,22 @@ Public Class frmBackup
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Shows a message on the window's own thread, also when a worker asks: under Mono, a message
+    ''' box on a worker thread can crash the program.
+    ''' </summary>
+    Private Function MsgBox(ByVal Prompt As Object) As MsgBoxResult
+        If Me.InvokeRequired Then Return Me.Invoke(Function() Interaction.MsgBox(Prompt))
+        Return Interaction.MsgBox(Prompt)
+    End Function
+
     Private Function ApplicationPath() As String
         Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location)
     End Function
     Private Sub Import()
         Try
 
-            Dim strConn As String = "server=" & Server & ";user=" & User & ";pwd=" & PW & ";database=" & ImportDatabase & ";"
+            Dim strConn As String = "server=" & Server & ";port=" & Port & ";user=" & User & ";pwd=" & PW & ";database=" & ImportDatabase & ";"
 
             ' Create Sql Connection
             Using conn As New MySqlConnection(strConn)
@@ -259,9 +269,11 @@ Public Class frmBackup
                 Dim fi As New System.IO.FileInfo(fname)
                 If fi.Exists Then
                     ' 2097152 bytes is 2 MiB (2 * 1024 * 1024). A larger log is renamed to
-                    ' Error.txt_ followed by the short date, and a new Error.txt is started below.
+                    ' Error.txt_ followed by the short date ('/' read as '.'), and the time too
+                    ' when that day's name is taken, and a new Error.txt is started below.
                     If fi.Length > 2097152 Then
-                        Dim newFileNAme As String = fname & "_" & Now.ToShortDateString
+                        Dim newFileNAme As String = fname & "_" & Now.ToShortDateString.Replace("/", ".")
+                        If IO.File.Exists(newFileNAme) Then newFileNAme = newFileNAme & "_" & Format(Now, "HH_mm_ss")
                         fi.MoveTo(newFileNAme)
                     End If
 
@@ -288,6 +300,7 @@ Public Class frmBackup
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ProgressBar1.Visible = False
+        btnImport.Enabled = True
         If SuccessImport = True Then
             MessageBox.Show("Die Datei '" & txtImportFile.Text & "' wurde erfolgreich in die Datenbank '" & ImportDatabase & "' eingelesen.", "Wiederherstellung")
         Else
@@ -301,6 +314,7 @@ Public Class frmBackup
 
     Private Sub BackgroundWorker2_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
         ProgressBar1.Visible = False
+        btnExport.Enabled = True
         If SuccessExport = True Then
             MessageBox.Show("Export erfolgreich abgeschlossen")
         Else
@@ -326,6 +340,8 @@ Public Class frmBackup
             ProgressBar1.Style = ProgressBarStyle.Marquee
             ProgressBar1.MarqueeAnimationSpeed = 30
 
+            ' Disabled until the export ends, as the worker can't start again while it runs.
+            btnExport.Enabled = False
             BackgroundWorker2.RunWorkerAsync()
         End If
     End Sub
@@ -346,7 +362,7 @@ Public Class frmBackup
 
     ''' <summary>
     ''' The one checked database becomes the export source, and its tables load on
-    ''' BackgroundWorker3.
+    ''' BackgroundWorker3; while it is busy, they load when it is done.
     ''' </summary>
     Private Sub ListView2_ItemChecked(sender As Object, e As ItemCheckedEventArgs) Handles ListView2.ItemChecked
         For Each item As ListViewItem In ListView2.CheckedItems
@@ -359,7 +375,7 @@ Public Class frmBackup
             ProgressBar1.Visible = True
             ProgressBar1.Style = ProgressBarStyle.Marquee
             ProgressBar1.MarqueeAnimationSpeed = 30
-            BackgroundWorker3.RunWorkerAsync()
+            If BackgroundWorker3.IsBusy = False Then BackgroundWorker3.RunWorkerAsync(Database)
         Next
     End Sub
 
@@ -418,6 +434,8 @@ Public Class frmBackup
                 ProgressBar1.Style = ProgressBarStyle.Marquee
                 ProgressBar1.MarqueeAnimationSpeed = 30
 
+                ' Disabled until the import ends, as the worker can't start again while it runs.
+                btnImport.Enabled = False
                 BackgroundWorker1.RunWorkerAsync()
             End If
 
@@ -459,6 +477,8 @@ Public Class frmBackup
     ''' The one checked database becomes the import target.
     ''' </summary>
     Private Sub ListView3_ItemChecked(sender As Object, e As ItemCheckedEventArgs) Handles ListView3.ItemChecked
+        ' With nothing checked, there is no import target.
+        ImportDatabase = ""
         For Each item As ListViewItem In ListView3.CheckedItems
             If item.Checked = True Then
                 ImportDatabase = item.Text
@@ -494,6 +514,7 @@ Public Class frmBackup
     End Sub
     Private Sub BackgroundWorker3_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker3.DoWork
         LoadTables()
+        e.Result = e.Argument
     End Sub
     Private Sub BackgroundWorker3_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker3.RunWorkerCompleted
         ' RunWorkerCompleted runs on the UI thread, so the ListView can be filled here from the
@@ -502,10 +523,17 @@ Public Class frmBackup
 
         ListView1.View = View.Details
         ListView1.CheckBoxes = True
+        ' The tables checked so far belong to the list that is replaced here.
+        listTables.Clear()
         ShowDataInLvw(dtTables, ListView1)
         ' ShowDataInLvw names columns after the DataTable columns; the header is renamed
-        ' afterwards.
-        ListView1.Columns.Item(0).Text = "Tabellen Name"
+        ' afterwards, where the query gave one.
+        If ListView1.Columns.Count > 0 Then ListView1.Columns.Item(0).Text = "Tabellen Name"
+        ' A database checked while these tables loaded is loaded now.
+        If e.Result <> Database Then
+            ProgressBar1.Visible = True
+            BackgroundWorker3.RunWorkerAsync(Database)
+        End If
     End Sub
 
     ''' <summary>
@@ -519,6 +547,7 @@ Public Class frmBackup
         User = txtUser.Text
         PW = txtPW.Text
         Database = ""
+        ImportDatabase = ""
 
         ListView1.Clear()
         ListView2.Clear()
@@ -540,8 +569,8 @@ Public Class frmBackup
 
     Private Sub cbDBs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbDBs.SelectedIndexChanged
         Dim u As New DAO.DBEngine
-        Dim db As DAO.Database
-        Dim rst As DAO.Recordset
+        Dim db As DAO.Database = Nothing
+        Dim rst As DAO.Recordset = Nothing
         Dim pfad As String
         Dim counter As Integer = 0
         Try
@@ -568,6 +597,10 @@ Public Class frmBackup
             MessageBox.Show("Es wurden " & counter & " Tabellen markiert")
         Catch ex As Exception
             WriteErrorLog(ex.Message & " " & ex.StackTrace)
+        Finally
+            ' Releases the file, whether or not the tables were found.
+            If rst IsNot Nothing Then rst.Close()
+            If db IsNot Nothing Then db.Close()
         End Try
 
     End Sub
