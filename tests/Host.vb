@@ -31,7 +31,7 @@ Public Module Host
     End Function
 
     Public Function Mono(ByVal Program As String, ByVal Argument As String, Optional ByVal Test As String = "", Optional ByVal Options As String = "--debug") As Process
-        Dim Start As New ProcessStartInfo("mono", Options & " """ & Program & """ " & Argument) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim Start As New ProcessStartInfo("mono", Options & " """ & Program & """ " & Argument) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Start.EnvironmentVariables("MONO_IOMAP") = "all"
         Start.EnvironmentVariables("LANG") = "de_DE.UTF-8"
         Start.EnvironmentVariables("FORM_TEST") = Test
@@ -50,23 +50,30 @@ Public Module Host
     ''' of its messages by clicking OK until it ends. Returns the texts of the messages.
     ''' </summary>
     Public Function RunLite(ByVal Root As String, ByVal Argument As String) As List(Of String)
-        ' The trace prints each message's text, as mono reads the arguments of MessageBox.Show.
-        Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """", "", "--debug --trace=M:System.Windows.Forms.MessageBox:Show")
-
-        Dim Output As Task(Of String) = P.StandardOutput.ReadToEndAsync()
-        Dim Clicked As String = ""
-        Dim ClickedAt As Date
-        Dim Deadline As Date = Now.AddMinutes(2)
-        Do Until P.WaitForExit(300)
-            If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
-            Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
-            ' A message is clicked once; a click that came before the box took input is repeated.
-            If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
-                Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
-                Clicked = Ok
-                ClickedAt = Now
-            End If
-        Loop
+        Dim Output, Errors As Task(Of String)
+        Dim Attempt As Integer = 0
+        ' Now and then mono can't open the display for the program's window; as nothing of the
+        ' program has run then, that run is made once more.
+        Do
+            Attempt += 1
+            ' The trace prints each message's text, as mono reads the arguments of MessageBox.Show.
+            Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """", "", "--debug --trace=M:System.Windows.Forms.MessageBox:Show")
+            Output = P.StandardOutput.ReadToEndAsync()
+            Errors = P.StandardError.ReadToEndAsync()
+            Dim Clicked As String = ""
+            Dim ClickedAt As Date
+            Dim Deadline As Date = Now.AddMinutes(2)
+            Do Until P.WaitForExit(300)
+                If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
+                Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
+                ' A message is clicked once; a click that came before the box took input is repeated.
+                If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
+                    Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
+                    Clicked = Ok
+                    ClickedAt = Now
+                End If
+            Loop
+        Loop While Attempt = 1 AndAlso Errors.Result.Contains("Could not open display")
         Return Text.RegularExpressions.Regex.Matches(Output.Result, "MessageBox:Show \(.*?\)\(\[STRING:0x[0-9a-f]+:(.*?)\](, |\))", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).Select(Function(M) M.Groups(1).Value).ToList()
     End Function
 
@@ -123,11 +130,20 @@ Public Module Host
     ''' </summary>
     Public Function RanInProgramFolder(ByVal Test As String) As Boolean
         If Environment.GetEnvironmentVariable("FORM_TEST") = Test Then Return False
-        Dim P As Process = Mono(Path.Combine(Lay(), "HW", "Tools", "Tests.exe"), "", Test)
-        Dim Output As Task(Of String) = P.StandardOutput.ReadToEndAsync()
-        If Not P.WaitForExit(180000) Then P.Kill()
-        P.WaitForExit()
-        Assert.True(P.ExitCode = 0, Output.Result)
+        Dim Output, Errors As Task(Of String)
+        Dim P As Process
+        Dim Attempt As Integer = 0
+        ' Now and then mono can't open the display for that run's first window; as nothing of the
+        ' program has run then, that run is made once more.
+        Do
+            Attempt += 1
+            P = Mono(Path.Combine(Lay(), "HW", "Tools", "Tests.exe"), "", Test)
+            Output = P.StandardOutput.ReadToEndAsync()
+            Errors = P.StandardError.ReadToEndAsync()
+            If Not P.WaitForExit(180000) Then P.Kill()
+            P.WaitForExit()
+        Loop While P.ExitCode <> 0 AndAlso Attempt = 1 AndAlso Errors.Result.Contains("Could not open display")
+        Assert.True(P.ExitCode = 0, Output.Result & Errors.Result)
         Return True
     End Function
 
