@@ -50,31 +50,45 @@ Public Module Host
     ''' of its messages by clicking OK until it ends. Returns the texts of the messages.
     ''' </summary>
     Public Function RunLite(ByVal Root As String, ByVal Argument As String) As List(Of String)
-        Dim Output, Errors As Task(Of String)
+        Dim Output As String = "", Errors As String = ""
+        ' The trace prints each message's text, as mono reads the arguments of MessageBox.Show.
+        Run(Function() Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """", "", "--debug --trace=M:System.Windows.Forms.MessageBox:Show"),
+            Sub(P)
+                Dim Clicked As String = ""
+                Dim ClickedAt As Date
+                Dim Deadline As Date = Now.AddMinutes(2)
+                Do Until P.WaitForExit(300)
+                    If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
+                    Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
+                    ' A message is clicked once; a click that came before the box took input is repeated.
+                    If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
+                        Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
+                        Clicked = Ok
+                        ClickedAt = Now
+                    End If
+                Loop
+            End Sub, Output, Errors)
+        Return Text.RegularExpressions.Regex.Matches(Output, "MessageBox:Show \(.*?\)\(\[STRING:0x[0-9a-f]+:(.*?)\](, |\))", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).Select(Function(M) M.Groups(1).Value).ToList()
+    End Function
+
+    ''' <summary>
+    ''' Starts a run with Start, waits for its end with WaitFor, and returns it with what it wrote.
+    ''' Now and then mono can't open the display for a run's first window; as nothing of the
+    ''' program has run then, that run is made once more.
+    ''' </summary>
+    Private Function Run(ByVal Start As Func(Of Process), ByVal WaitFor As Action(Of Process), ByRef Output As String, ByRef Errors As String) As Process
+        Dim P As Process
         Dim Attempt As Integer = 0
-        ' Now and then mono can't open the display for the program's window; as nothing of the
-        ' program has run then, that run is made once more.
         Do
             Attempt += 1
-            ' The trace prints each message's text, as mono reads the arguments of MessageBox.Show.
-            Dim P As Process = Mono(Path.Combine(Root, "HW", "Tools", "PNMySQLBackupLite.exe"), """" & Argument & """", "", "--debug --trace=M:System.Windows.Forms.MessageBox:Show")
-            Output = P.StandardOutput.ReadToEndAsync()
-            Errors = P.StandardError.ReadToEndAsync()
-            Dim Clicked As String = ""
-            Dim ClickedAt As Date
-            Dim Deadline As Date = Now.AddMinutes(2)
-            Do Until P.WaitForExit(300)
-                If Now > Deadline Then P.Kill() : Throw New TimeoutException("PNMySQLBackupLite did not end")
-                Dim Ok As String = Xdotool("search --onlyvisible --name ^OK$")
-                ' A message is clicked once; a click that came before the box took input is repeated.
-                If Ok <> "" AndAlso (Ok <> Clicked OrElse Now > ClickedAt.AddSeconds(2)) Then
-                    Xdotool("mousemove --window " & Ok.Split()(0) & " 5 5 click 1")
-                    Clicked = Ok
-                    ClickedAt = Now
-                End If
-            Loop
-        Loop While Attempt = 1 AndAlso Errors.Result.Contains("Could not open display")
-        Return Text.RegularExpressions.Regex.Matches(Output.Result, "MessageBox:Show \(.*?\)\(\[STRING:0x[0-9a-f]+:(.*?)\](, |\))", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).Select(Function(M) M.Groups(1).Value).ToList()
+            P = Start()
+            Dim Out As Task(Of String) = P.StandardOutput.ReadToEndAsync()
+            Dim Err As Task(Of String) = P.StandardError.ReadToEndAsync()
+            WaitFor(P)
+            Output = Out.Result
+            Errors = Err.Result
+        Loop While P.ExitCode <> 0 AndAlso Attempt = 1 AndAlso Errors.Contains("Could not open display")
+        Return P
     End Function
 
     Public Function ErrorLog(ByVal Root As String) As String
@@ -130,20 +144,13 @@ Public Module Host
     ''' </summary>
     Public Function RanInProgramFolder(ByVal Test As String) As Boolean
         If Environment.GetEnvironmentVariable("FORM_TEST") = Test Then Return False
-        Dim Output, Errors As Task(Of String)
-        Dim P As Process
-        Dim Attempt As Integer = 0
-        ' Now and then mono can't open the display for that run's first window; as nothing of the
-        ' program has run then, that run is made once more.
-        Do
-            Attempt += 1
-            P = Mono(Path.Combine(Lay(), "HW", "Tools", "Tests.exe"), "", Test)
-            Output = P.StandardOutput.ReadToEndAsync()
-            Errors = P.StandardError.ReadToEndAsync()
-            If Not P.WaitForExit(180000) Then P.Kill()
-            P.WaitForExit()
-        Loop While P.ExitCode <> 0 AndAlso Attempt = 1 AndAlso Errors.Result.Contains("Could not open display")
-        Assert.True(P.ExitCode = 0, Output.Result & Errors.Result)
+        Dim Output As String = "", Errors As String = ""
+        Dim P As Process = Run(Function() Mono(Path.Combine(Lay(), "HW", "Tools", "Tests.exe"), "", Test),
+                               Sub(Child)
+                                   If Not Child.WaitForExit(180000) Then Child.Kill()
+                                   Child.WaitForExit()
+                               End Sub, Output, Errors)
+        Assert.True(P.ExitCode = 0, Output & Errors)
         Return True
     End Function
 
