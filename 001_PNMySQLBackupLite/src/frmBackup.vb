@@ -324,7 +324,7 @@ Public Class frmBackup
 
                 Dim DatabaseFolder As String = Me.getHandwerkDirectory() & "\" & Me.AppAccess
 
-                Dim tmpRet As String
+                Dim strConn As String
 
                 Dim DS As New DataSet
                 DS.ReadXml(Me.getTempDirectory() & "\hwExternDBs.xml")
@@ -333,9 +333,9 @@ Public Class frmBackup
 
                 For Each DR As DataRow In DRT
 
-                    tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & ";"
+                    strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & ";"
 
-                    Dim connTmp As New MySqlConnection(tmpRet)
+                    Dim connTmp As New MySqlConnection(strConn)
                     Dim tmpDT As New DataTable
 
                     Using connTmp
@@ -360,17 +360,17 @@ Public Class frmBackup
 
                     End Using
 
-                    For Each tdfName As DataRow In tmpDT.Rows
+                    For Each tableRow As DataRow In tmpDT.Rows
 
                         ' Tables are matched to TdfName without regard to case. Matching tables
                         ' without a utf8 collation are only reported, never exported.
-                        If tdfName("TABLE_COLLATION").ToString.Contains("utf8") = True Then
-                            If tdfName("Table_Name").ToString.ToLower = DR("TdfName").ToString.ToLower Then
-                                Me.listTables.Add(tdfName("Table_Name").ToString)
+                        If tableRow("TABLE_COLLATION").ToString.Contains("utf8") = True Then
+                            If tableRow("Table_Name").ToString.ToLower = DR("TdfName").ToString.ToLower Then
+                                Me.listTables.Add(tableRow("Table_Name").ToString)
                             End If
                         Else
-                            If tdfName("Table_Name").ToString.ToLower = DR("TdfName").ToString.ToLower Then
-                                Me.listErrorTables.Add(tdfName("Table_Name").ToString)
+                            If tableRow("Table_Name").ToString.ToLower = DR("TdfName").ToString.ToLower Then
+                                Me.listErrorTables.Add(tableRow("Table_Name").ToString)
                             End If
                         End If
 
@@ -413,7 +413,7 @@ Public Class frmBackup
                     End If
 
                     ' Connection Timeout is given in seconds.
-                    tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & "; Connection Timeout=99999 "
+                    strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.DB_List(Me.DB_List_ToExport(i)) & "; Connection Timeout=99999 "
                     ' Example: DATEN.MDB exported at 14:05 gives DATEN_yyyy_MM_dd_14_05.sql, with
                     ' the current date filled in.
                     Dim fName As String = Me.ExportFolder & "\" & Me.DB_List_ToExport(i).Replace(".MDB", "") & "_" & Format(Now(), "yyyy_MM_dd") & "_" & Format(Now(), "HH_mm") & ".sql"
@@ -421,7 +421,7 @@ Public Class frmBackup
                     Dim NetWriteTimeout As Integer = CInt(getMySQLVariables(Me.DB_List(Me.DB_List_ToExport(i)), "net_write_timeout"))
                     Dim NetReadTimeout As Integer = CInt(getMySQLVariables(Me.DB_List(Me.DB_List_ToExport(i)), "net_read_timeout"))
 
-                    Using conn As New MySqlConnection(tmpRet)
+                    Using conn As New MySqlConnection(strConn)
 
                         Using cmd As New MySqlCommand
 
@@ -574,16 +574,16 @@ Public Class frmBackup
                 If IsNumeric(Folder_Name) = True Then
 
                     Dim Folder_Name_Number As Integer = Convert.ToInt32(Folder_Name)
-                    Dim notDone As Boolean = False
+                    Dim Done As Boolean = False
 
-                    Do Until notDone = True
+                    Do Until Done = True
 
                         Folder_Name_Number = Folder_Name_Number + 1
 
                         Dim subFolder_Renumber As New DirectoryInfo(ListFolders(i).ToString)
                         If IO.Directory.Exists(Folder & "\" & Folder_Name_Number) = False Then
                             subFolder_Renumber.MoveTo(Folder & "\" & Folder_Name_Number)
-                            notDone = True
+                            Done = True
                         End If
 
                     Loop
@@ -739,8 +739,8 @@ Public Class frmBackup
     ''' </summary>
     Private Function getMySQLVariables(ByVal DBName As String, ByVal VarName As String) As String
 
-        Dim tmpRet As String = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
-        Dim conn As New MySqlConnection(tmpRet)
+        Dim strConn As String = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+        Dim conn As New MySqlConnection(strConn)
         Dim myDT As New DataTable
 
         Using conn
@@ -779,9 +779,9 @@ Public Class frmBackup
     ''' </summary>
     Private Function SetMySQL_Timeout(ByVal DBName As String, ByVal Write_Timeout As Integer, ByVal Read_Timeout As Integer)
 
-        Dim tmpRet As String
-        tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
-        Dim conn As New MySqlConnection(tmpRet)
+        Dim strConn As String
+        strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+        Dim conn As New MySqlConnection(strConn)
 
         Using conn
 
@@ -808,10 +808,10 @@ Public Class frmBackup
 
         Try
 
-            Dim tmpRet As String
-            tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+            Dim strConn As String
+            strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
 
-            Dim conn As New MySqlConnection(tmpRet)
+            Dim conn As New MySqlConnection(strConn)
 
             Using conn
 
@@ -842,10 +842,10 @@ Public Class frmBackup
 
         Try
 
-            Dim tmpRet As String
-            tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
+            Dim strConn As String
+            strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & DBName & ";"
 
-            Dim conn As New MySqlConnection(tmpRet)
+            Dim conn As New MySqlConnection(strConn)
 
             Dim DT As New DataTable
 
@@ -908,10 +908,10 @@ Public Class frmBackup
             ' conn is opened below.
             Set_MySQL_MaxAllowedPacket(Me.ImportDB, Me.max_AllowedPacket)
 
-            Dim tmpRet = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.ImportDB & ";"
+            Dim strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.ImportDB & ";"
             Dim successImport As Boolean = False
 
-            Dim conn As New MySqlConnection(tmpRet)
+            Dim conn As New MySqlConnection(strConn)
 
             Using conn
 

@@ -145,11 +145,11 @@ Public Class frmBackup
     Private Function getHandwerkDirectory() As String
         Try
             Dim WorkingDirectory As String = Application.StartupPath
-            Dim i As New DirectoryInfo(WorkingDirectory)
+            Dim dirInfo As New DirectoryInfo(WorkingDirectory)
             ' Returns the folder one level above the executable's folder, where hw2000.ini and
             ' hw2000.mdb are looked up. Any failure yields "".
-            Dim o As New DirectoryInfo(i.Parent.FullName)
-            Return o.ToString
+            Dim dirParent As New DirectoryInfo(dirInfo.Parent.FullName)
+            Return dirParent.ToString
         Catch ex As Exception
             Return ""
         End Try
@@ -272,9 +272,9 @@ Public Class frmBackup
                     ' Error.txt_ followed by the short date ('/' read as '.'), and the time too
                     ' when that day's name is taken, and a new Error.txt is started below.
                     If fi.Length > 2097152 Then
-                        Dim newFileNAme As String = fname & "_" & Now.ToShortDateString.Replace("/", ".")
-                        If IO.File.Exists(newFileNAme) Then newFileNAme = newFileNAme & "_" & Format(Now, "HH_mm_ss")
-                        fi.MoveTo(newFileNAme)
+                        Dim newFileName As String = fname & "_" & Now.ToShortDateString.Replace("/", ".")
+                        If IO.File.Exists(newFileName) Then newFileName = newFileName & "_" & Format(Now, "HH_mm_ss")
+                        fi.MoveTo(newFileName)
                     End If
 
                 End If
@@ -568,14 +568,14 @@ Public Class frmBackup
     End Sub
 
     Private Sub cbDBs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbDBs.SelectedIndexChanged
-        Dim u As New DAO.DBEngine
+        Dim Engine As New DAO.DBEngine
         Dim db As DAO.Database = Nothing
         Dim rst As DAO.Recordset = Nothing
         Dim pfad As String
         Dim counter As Integer = 0
         Try
             pfad = getHandwerkDirectory() & "\hw2000.mdb"
-            db = u.OpenDatabase(pfad)
+            db = Engine.OpenDatabase(pfad)
             ' Doubling single quotes keeps the chosen name inside one string literal. Selecting
             ' "Lager" matches rows whose DBName is 'Lager.mdb'.
             rst = db.OpenRecordset("Select * From hwExternDBs Where DBName = '" & Replace(cbDBs.Text, "'", "''") & ".mdb'")
