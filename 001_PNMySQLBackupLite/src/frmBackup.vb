@@ -533,9 +533,9 @@ Public Class frmBackup
                     Count = Count + 1
 
                     If Count >= MaxNumberOfSubFolders Then
-                        ListFoldersToRemove.Add(SubDinfo.FullName.ToString)
+                        ListFoldersToRemove.Add(SubDinfo.FullName)
                     Else
-                        ListFolders.Add(SubDinfo.FullName.ToString)
+                        ListFolders.Add(SubDinfo.FullName)
                     End If
 
                 Next
@@ -553,7 +553,7 @@ Public Class frmBackup
             Else
 
                 For Each SubDinfo As DirectoryInfo In dinfo.GetDirectories
-                    ListFolders.Add(SubDinfo.FullName.ToString)
+                    ListFolders.Add(SubDinfo.FullName)
                 Next
 
             End If
@@ -566,8 +566,8 @@ Public Class frmBackup
 
             For i As Integer = ListFolders.Count - 1 To 0 Step -1
 
-                Dim subFolder As New DirectoryInfo(ListFolders(i).ToString)
-                Dim Folder_Name As String = subFolder.Name.ToString
+                Dim subFolder As New DirectoryInfo(ListFolders(i))
+                Dim Folder_Name As String = subFolder.Name
 
 
                 ' Folders whose names are not numeric are kept but never renamed.
@@ -580,7 +580,7 @@ Public Class frmBackup
 
                         Folder_Name_Number = Folder_Name_Number + 1
 
-                        Dim subFolder_Renumber As New DirectoryInfo(ListFolders(i).ToString)
+                        Dim subFolder_Renumber As New DirectoryInfo(ListFolders(i))
                         If IO.Directory.Exists(Folder & "\" & Folder_Name_Number) = False Then
                             subFolder_Renumber.MoveTo(Folder & "\" & Folder_Name_Number)
                             Done = True
@@ -787,9 +787,9 @@ Public Class frmBackup
 
             conn.Open()
             Dim cmdW As New MySqlCommand("set @@global.net_write_timeout=" & Write_Timeout, conn)
-            Dim wTO As Integer = cmdW.ExecuteNonQuery()
+            cmdW.ExecuteNonQuery()
             Dim cmdR As New MySqlCommand("set @@global.net_read_timeout=" & Read_Timeout, conn)
-            Dim rTO As Integer = cmdR.ExecuteNonQuery()
+            cmdR.ExecuteNonQuery()
 
             conn.Close()
 
@@ -821,7 +821,7 @@ Public Class frmBackup
 
                     conn.Open()
                     MyCommand.CommandText = "SET GLOBAL max_allowed_packet=" & ValueMB & "*1024*1024;"
-                    Dim result As Integer = MyCommand.ExecuteNonQuery()
+                    MyCommand.ExecuteNonQuery()
                     conn.Close()
 
                 End Using
@@ -909,7 +909,6 @@ Public Class frmBackup
             Set_MySQL_MaxAllowedPacket(Me.ImportDB, Me.max_AllowedPacket)
 
             Dim strConn = "server=" & Me.Server & ";port=" & Me.Port & ";user=" & Me.User & ";pwd=" & Me.PW & ";database=" & Me.ImportDB & ";"
-            Dim successImport As Boolean = False
 
             Dim conn As New MySqlConnection(strConn)
 

@@ -44,8 +44,7 @@ Public Class frmBackup
                 txtPW.Text = PW
                 ConfigDat = Nothing
 
-                Dim dtDatabases As New DataTable
-                dtDatabases = ShowDatabases()
+                Dim dtDatabases As DataTable = ShowDatabases()
 
                 ListView2.View = View.Details
                 ListView2.CheckBoxes = True
@@ -226,15 +225,12 @@ Public Class frmBackup
             Using conn As New MySqlConnection(strConn)
 
                 ' Create Command
-                Dim restoreCmd As New MySqlCommand
-                ' Timeout in seconds: 80000 s is about 22 hours, so a large restore is not cut off
-                ' by the command's default timeout.
-                restoreCmd.CommandTimeout = 80000
-                ' cmd and restoreCmd are the same object; this Using disposes it when the import
-                ' ends.
-                Using cmd As MySqlCommand = restoreCmd
+                Using cmd As New MySqlCommand
+                    ' Timeout in seconds: 80000 s is about 22 hours, so a large restore is not cut
+                    ' off by the command's default timeout.
+                    cmd.CommandTimeout = 80000
                     ' Create Restore Helper
-                    Using mb As New MySqlBackup(restoreCmd)
+                    Using mb As New MySqlBackup(cmd)
                         ' Set Connection
                         cmd.Connection = conn
                         ' Open Connection
@@ -285,7 +281,7 @@ Public Class frmBackup
                 s.BaseStream.Seek(0, SeekOrigin.End)
                 s.WriteLine()
                 s.Write(Now)
-                s.Write(" " & ErrorMessage & Chr(13) & Chr(10) & _
+                s.Write(" " & ErrorMessage & vbCrLf & _
                        "---------------------------------------------------------------------------------------------------------------------------------")
                 s.Close()
                 fa.Close()
@@ -346,8 +342,7 @@ Public Class frmBackup
         End If
     End Sub
     Private Sub btnShowTables_Click(sender As Object, e As EventArgs)
-        Dim dtDatabases As New DataTable
-        dtDatabases = ShowDatabases()
+        Dim dtDatabases As DataTable = ShowDatabases()
 
         ListView2.View = View.Details
         ListView2.CheckBoxes = True
@@ -555,8 +550,7 @@ Public Class frmBackup
         dtTables = Nothing
         listTables.Clear()
 
-        Dim dtDatabases As New DataTable
-        dtDatabases = ShowDatabases()
+        Dim dtDatabases As DataTable = ShowDatabases()
 
         ListView2.View = View.Details
         ListView2.CheckBoxes = True
