@@ -931,38 +931,38 @@ Public Class frmBackup
 
                             Me.StatusText = "Importiere " & fName & " in die " & Me.ImportDB & " - Datenbank"
 
-                                Using MySqlB As New MySqlBackup(ImportCMD)
+                            Using MySqlB As New MySqlBackup(ImportCMD)
 
-                                    ImportCMD.Connection = conn
-                                    conn.Open()
+                                ImportCMD.Connection = conn
+                                conn.Open()
 
-                                    MySqlB.ImportInfo.TargetDatabase = Me.ImportDB
-                                    ' The export keeps only utf8 tables, so the dumps are read
-                                    ' back as utf8.
-                                    MySqlB.ImportInfo.DatabaseDefaultCharSet = "utf8"
+                                MySqlB.ImportInfo.TargetDatabase = Me.ImportDB
+                                ' The export keeps only utf8 tables, so the dumps are read
+                                ' back as utf8.
+                                MySqlB.ImportInfo.DatabaseDefaultCharSet = "utf8"
 
-                                    Try
+                                Try
 
-                                        MySqlB.ImportFromFile(fName)
-                                        ImpOK = True
+                                    MySqlB.ImportFromFile(fName)
+                                    ImpOK = True
 
-                                    Catch ex As Exception
-                                        ImpOK = False
-                                        ImpFailed = True
-                                        MsgBox(ex.Message)
-                                        Me.WriteErrorLog(ex.Message & "_" & ex.StackTrace)
-                                    End Try
-                                    ' Any non-empty ErrorLogFile counts as a failed import; it is
-                                    ' logged and shown.
-                                    If MySqlB.ImportInfo.ErrorLogFile <> "" Then
-                                        ImpOK = False
-                                        ImpFailed = True
-                                        Me.WriteErrorLog(MySqlB.ImportInfo.ErrorLogFile)
-                                        MsgBox(MySqlB.ImportInfo.ErrorLogFile)
-                                    End If
-                                    conn.Close()
+                                Catch ex As Exception
+                                    ImpOK = False
+                                    ImpFailed = True
+                                    MsgBox(ex.Message)
+                                    Me.WriteErrorLog(ex.Message & "_" & ex.StackTrace)
+                                End Try
+                                ' Any non-empty ErrorLogFile counts as a failed import; it is
+                                ' logged and shown.
+                                If MySqlB.ImportInfo.ErrorLogFile <> "" Then
+                                    ImpOK = False
+                                    ImpFailed = True
+                                    Me.WriteErrorLog(MySqlB.ImportInfo.ErrorLogFile)
+                                    MsgBox(MySqlB.ImportInfo.ErrorLogFile)
+                                End If
+                                conn.Close()
 
-                                End Using
+                            End Using
 
                         End If
 
