@@ -230,15 +230,6 @@ Public Class frmBackup
 
     End Function
 
-    ''' <summary>
-    ''' Shows a message on the window's own thread, also when the export or import worker asks:
-    ''' under Mono, a message box on a worker thread can crash the program.
-    ''' </summary>
-    Private Function MsgBox(ByVal Prompt As Object) As MsgBoxResult
-        If Me.InvokeRequired Then Return Me.Invoke(Function() Interaction.MsgBox(Prompt))
-        Return Interaction.MsgBox(Prompt)
-    End Function
-
     Private Function ApplicationPath() As String
         Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location)
     End Function
